@@ -15,6 +15,7 @@ Namespace ASP
 <System.Runtime.CompilerServices.CompilerGlobalScope()>
 Public Class crm_login_aspx
     Inherits Global.CRM_Login
+    Implements System.Web.SessionState.IRequiresSessionState
 
 
 #Region "Declaration"
@@ -118,7 +119,8 @@ Public Class crm_login_aspx
         progress.ID = "UpdateProgress1"
         ' The fixed position keeps the indicator in place while the panel underneath is being
         ' replaced.
-        DirectCast(progress, System.Web.UI.IAttributeAccessor).SetAttribute("style", "position: fixed; margin-top: 180px;" & vbCrLf & "                    margin-left: 40px; color: White;")
+        ' Mono's UpdateProgress does not implement IAttributeAccessor: there the style is left out.
+        If TypeOf CObj(progress) Is System.Web.UI.IAttributeAccessor Then DirectCast(CObj(progress), System.Web.UI.IAttributeAccessor).SetAttribute("style", "position: fixed; margin-top: 180px;" & vbCrLf & "                    margin-left: 40px; color: White;")
         result = progress
         Return result
     End Function
