@@ -52,17 +52,18 @@ Public Class CrmBLL
     ''' </summary>
     Public Function ValidateUser(ByVal sUserName As String, ByVal sPassword As String) As UserProfileDto
         Dim User As New UserProfileDto
-        Dim rows As DataRowCollection = Fill("SELECT * FROM app_user WHERE usr_name = @p0 AND usr_password = @p1", sUserName, sPassword).Rows
-        If rows.Count > 0 Then
-            User.UserCode = rows(0)("usr_code").ToString()
-            User.UserName = rows(0)("usr_name").ToString()
-            User.UserDesignation = rows(0)("usr_designation").ToString()
-            User.UserPassword = rows(0)("usr_password").ToString()
-            User.UserRealName = rows(0)("usr_real_name").ToString()
-            User.DoctorCode = rows(0)("doc_code").ToString()
-            User.GroupCode = rows(0)("grp_key").ToString()
-            User.DefaultHospital = rows(0)("default_hospital").ToString()
-            User.DefaultModule = rows(0)("default_module").ToString()
+        Dim table As DataTable = Fill("SELECT * FROM app_user WHERE usr_name = @p0 AND usr_password = @p1", sUserName, sPassword)
+        If table.Rows.Count > 0 Then
+            Dim row As DataRow = table.Rows(0)
+            User.UserCode = row("usr_code").ToString()
+            User.UserName = row("usr_name").ToString()
+            User.UserDesignation = row("usr_designation").ToString()
+            User.UserPassword = row("usr_password").ToString()
+            User.UserRealName = row("usr_real_name").ToString()
+            User.DoctorCode = row("doc_code").ToString()
+            User.GroupCode = row("grp_key").ToString()
+            User.DefaultHospital = row("default_hospital").ToString()
+            User.DefaultModule = row("default_module").ToString()
         End If
         Return User
     End Function
