@@ -14,9 +14,9 @@ Partial Public Class CRM_Login
                 If Request("txtUData") <> "" Then
                     Dim U As String
                     Dim P As String
-                    U = objGenFunc.GetDecriptData(Request("txtUData"), Request("txtKData"))
+                    U = objGenFunc.GetDecriptData(Request("txtUData"), System.Configuration.ConfigurationManager.AppSettings("HandOverKey"))
                     txtUsername.Value = U
-                    P = objGenFunc.GetDecriptData(Request("txtPData"), Request("txtKData"))
+                    P = objGenFunc.GetDecriptData(Request("txtPData"), System.Configuration.ConfigurationManager.AppSettings("HandOverKey"))
                     ValidateUser(U, P)
                 End If
                 txtUsername.Focus()
@@ -87,6 +87,8 @@ Partial Public Class CRM_Login
                 Session("DoCode") = ""
                 Session("HoCode") = ""
                 Session("LockSession") = "N"
+                ShowMessage(True, "Invalid username or password.")
+                Return False
             End If
             Return True
         Catch ex As Exception
@@ -113,7 +115,7 @@ Partial Public Class CRM_Login
 
     Private Sub RedirectModule(ByVal ModuleShortName As String)
         Try
-            Response.Redirect("CRMDashboard.aspx")
+            Response.Redirect("CRMDashboard.aspx", False)
         Catch ex As Exception
             ShowMessage(True, ex.Message)
         End Try

@@ -104,8 +104,9 @@ Public Class PageTests
 
     <Fact>
     Public Sub SignsInWithWhatAnotherPageHandsOver()
-        ' The user admin and the password admin123, encrypted as the README shows, with the key handover-key.
-        Dim handOver As New Dictionary(Of String, String) From {{"txtUData", "stgH7wWVZcMpo9+j7fZVAQ=="}, {"txtPData", "Vq6gYkBODp38ZbueVlteaw=="}, {"txtKData", "handover-key"}}
+        ' The user admin and the password admin123, encrypted as the README shows, with the site's key
+        ' (HandOverKey in web.config), which the request does not carry.
+        Dim handOver As New Dictionary(Of String, String) From {{"txtUData", "stgH7wWVZcMpo9+j7fZVAQ=="}, {"txtPData", "Vq6gYkBODp38ZbueVlteaw=="}}
         AssertRedirected(Send(New HttpRequestMessage(HttpMethod.Post, PageUrl) With {.Content = New FormUrlEncodedContent(handOver)}))
         handOver("txtUData") = ""
         AssertSignInForm(Send(New HttpRequestMessage(HttpMethod.Post, PageUrl) With {.Content = New FormUrlEncodedContent(handOver)}))
