@@ -53,8 +53,7 @@ Public Class crm_login_aspx
         Get
             ' With auto events off, methods named Page_Load and similar are not wired by name.
             ' Handlers in the base class need Handles clauses to run.
-            Dim result As Boolean = False
-            Return result
+            Return False
         End Get
     End Property
 
@@ -75,8 +74,7 @@ Public Class crm_login_aspx
     Public Overrides Function GetTypeHashCode() As Integer
         ' The constant identifies this page type for view state. Posted view state is checked
         ' against it, so it must not change while rendered pages are still in use.
-        Dim result As Integer = -1680425007
-        Return result
+        Return -1680425007
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
@@ -90,7 +88,6 @@ Public Class crm_login_aspx
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControlScriptManager2() As System.Web.UI.ScriptManager
-        Dim result As System.Web.UI.ScriptManager
         Dim manager As System.Web.UI.ScriptManager = New System.Web.UI.ScriptManager()
         ScriptManager2 = manager
         manager.ID = "ScriptManager2"
@@ -98,8 +95,7 @@ Public Class crm_login_aspx
         ' UpdateProgress1 appear.
         manager.SupportsPartialRendering = True
         manager.EnablePartialRendering = True
-        result = manager
-        Return result
+        Return manager
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
@@ -110,7 +106,6 @@ Public Class crm_login_aspx
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControlUpdateProgress1() As System.Web.UI.UpdateProgress
-        Dim result As System.Web.UI.UpdateProgress
         Dim progress As System.Web.UI.UpdateProgress = New System.Web.UI.UpdateProgress()
         UpdateProgress1 = progress
         ' The template is built when the progress control shows its content. No
@@ -120,14 +115,12 @@ Public Class crm_login_aspx
         ' The fixed position keeps the indicator in place while the panel underneath is being
         ' replaced.
         ' Mono's UpdateProgress does not implement IAttributeAccessor: there the style is left out.
-        If TypeOf CObj(progress) Is System.Web.UI.IAttributeAccessor Then DirectCast(CObj(progress), System.Web.UI.IAttributeAccessor).SetAttribute("style", "position: fixed; margin-top: 180px;" & vbCrLf & "                    margin-left: 40px; color: White;")
-        result = progress
-        Return result
+        If TypeOf CObj(progress) Is System.Web.UI.IAttributeAccessor Then DirectCast(progress, System.Web.UI.IAttributeAccessor).SetAttribute("style", "position: fixed; margin-top: 180px;" & vbCrLf & "                    margin-left: 40px; color: White;")
+        Return progress
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControltxtUsername() As System.Web.UI.HtmlControls.HtmlInputText
-        Dim result As System.Web.UI.HtmlControls.HtmlInputText
         Dim input As System.Web.UI.HtmlControls.HtmlInputText = New System.Web.UI.HtmlControls.HtmlInputText()
         txtUsername = input
         DirectCast(input, System.Web.UI.IAttributeAccessor).SetAttribute("type", "text")
@@ -138,25 +131,21 @@ Public Class crm_login_aspx
         ' back by.
         input.Name = "txtUsername"
         input.ID = "txtUsername"
-        result = input
-        Return result
+        Return input
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControltxtPassword() As System.Web.UI.HtmlControls.HtmlInputPassword
-        Dim result As System.Web.UI.HtmlControls.HtmlInputPassword
         Dim input As System.Web.UI.HtmlControls.HtmlInputPassword = New System.Web.UI.HtmlControls.HtmlInputPassword()
         txtPassword = input
         DirectCast(input, System.Web.UI.IAttributeAccessor).SetAttribute("type", "password")
         input.Name = "txtPassword"
         input.ID = "txtPassword"
-        result = input
-        Return result
+        Return input
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControldivMessage() As System.Web.UI.HtmlControls.HtmlGenericControl
-        Dim result As System.Web.UI.HtmlControls.HtmlGenericControl
         Dim div As System.Web.UI.HtmlControls.HtmlGenericControl = New System.Web.UI.HtmlControls.HtmlGenericControl("div")
         divMessage = div
         ' Both panels' message boxes share this class. Each starts holding only whitespace until
@@ -165,26 +154,22 @@ Public Class crm_login_aspx
         div.ID = "divMessage"
         Dim parser As System.Web.UI.IParserAccessor = div
         parser.AddParsedSubObject(New System.Web.UI.LiteralControl(vbCrLf & "                            "))
-        result = div
-        Return result
+        Return div
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControlbtnLogin() As System.Web.UI.HtmlControls.HtmlInputSubmit
-        Dim result As System.Web.UI.HtmlControls.HtmlInputSubmit
         Dim button As System.Web.UI.HtmlControls.HtmlInputSubmit = New System.Web.UI.HtmlControls.HtmlInputSubmit()
         btnLogin = button
         DirectCast(button, System.Web.UI.IAttributeAccessor).SetAttribute("type", "submit")
         button.Value = "Login"
         button.Name = "btnLogin"
         button.ID = "btnLogin"
-        result = button
-        Return result
+        Return button
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControldivLogin() As System.Web.UI.HtmlControls.HtmlGenericControl
-        Dim result As System.Web.UI.HtmlControls.HtmlGenericControl
         Dim div As System.Web.UI.HtmlControls.HtmlGenericControl = New System.Web.UI.HtmlControls.HtmlGenericControl("div")
         divLogin = div
         div.TemplateControl = Me
@@ -210,13 +195,11 @@ Public Class crm_login_aspx
         loginButton = __BuildControlbtnLogin()
         parser.AddParsedSubObject(loginButton)
         parser.AddParsedSubObject(New System.Web.UI.LiteralControl(vbCrLf & "                                <div class=""clear"">" & vbCrLf & "                                </div>" & vbCrLf & "                            </div>" & vbCrLf & "                        "))
-        result = div
-        Return result
+        Return div
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControlddlHospital() As System.Web.UI.WebControls.DropDownList
-        Dim result As System.Web.UI.WebControls.DropDownList
         Dim list As System.Web.UI.WebControls.DropDownList = New System.Web.UI.WebControls.DropDownList()
         ddlHospital = list
         ' The skin is applied before CssClass is set, so the CssClass set here takes precedence
@@ -224,39 +207,33 @@ Public Class crm_login_aspx
         list.ApplyStyleSheetSkin(Me)
         list.ID = "ddlHospital"
         list.CssClass = "HospitalClass"
-        result = list
-        Return result
+        Return list
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControldivHosMessage() As System.Web.UI.HtmlControls.HtmlGenericControl
-        Dim result As System.Web.UI.HtmlControls.HtmlGenericControl
         Dim div As System.Web.UI.HtmlControls.HtmlGenericControl = New System.Web.UI.HtmlControls.HtmlGenericControl("div")
         divHosMessage = div
         DirectCast(div, System.Web.UI.IAttributeAccessor).SetAttribute("class", "divMessage")
         div.ID = "divHosMessage"
         Dim parser As System.Web.UI.IParserAccessor = div
         parser.AddParsedSubObject(New System.Web.UI.LiteralControl(vbCrLf & "                            "))
-        result = div
-        Return result
+        Return div
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControlbtnSelect() As System.Web.UI.HtmlControls.HtmlInputSubmit
-        Dim result As System.Web.UI.HtmlControls.HtmlInputSubmit
         Dim button As System.Web.UI.HtmlControls.HtmlInputSubmit = New System.Web.UI.HtmlControls.HtmlInputSubmit()
         btnSelect = button
         DirectCast(button, System.Web.UI.IAttributeAccessor).SetAttribute("type", "submit")
         button.Value = "Select"
         button.Name = "btnSelect"
         button.ID = "btnSelect"
-        result = button
-        Return result
+        Return button
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControldivHospital() As System.Web.UI.HtmlControls.HtmlGenericControl
-        Dim result As System.Web.UI.HtmlControls.HtmlGenericControl
         Dim div As System.Web.UI.HtmlControls.HtmlGenericControl = New System.Web.UI.HtmlControls.HtmlGenericControl("div")
         divHospital = div
         div.TemplateControl = Me
@@ -278,8 +255,7 @@ Public Class crm_login_aspx
         selectButton = __BuildControlbtnSelect()
         parser.AddParsedSubObject(selectButton)
         parser.AddParsedSubObject(New System.Web.UI.LiteralControl(vbCrLf & "                                <div class=""clear"">" & vbCrLf & "                                </div>" & vbCrLf & "                            </div>" & vbCrLf & "                        "))
-        result = div
-        Return result
+        Return div
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
@@ -299,20 +275,17 @@ Public Class crm_login_aspx
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControlUpdatepanel2() As System.Web.UI.UpdatePanel
-        Dim result As System.Web.UI.UpdatePanel
         Dim panel As System.Web.UI.UpdatePanel = New System.Web.UI.UpdatePanel()
         Updatepanel2 = panel
         ' Both panels sit inside this template, so switching between them in an asynchronous
         ' postback redraws only the panel content.
         panel.ContentTemplate = New System.Web.UI.CompiledTemplateBuilder(New System.Web.UI.BuildTemplateMethod(AddressOf __BuildControl__control4))
         panel.ID = "Updatepanel2"
-        result = panel
-        Return result
+        Return panel
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function __BuildControl__control2() As System.Web.UI.HtmlControls.HtmlForm
-        Dim result As System.Web.UI.HtmlControls.HtmlForm
         Dim form As System.Web.UI.HtmlControls.HtmlForm = New System.Web.UI.HtmlControls.HtmlForm()
         ' The form's "login active" class is written as it stands, and the page's styles can
         ' target it.
@@ -333,8 +306,7 @@ Public Class crm_login_aspx
         panel = __BuildControlUpdatepanel2()
         parser.AddParsedSubObject(panel)
         parser.AddParsedSubObject(New System.Web.UI.LiteralControl(vbCrLf & "                "))
-        result = form
-        Return result
+        Return form
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
